@@ -51,18 +51,18 @@ Public Class FormaBLL
         listaParametro.Add(Escapar(obj.taxa))
         listaParametro.Add(Escapar(CStr(obj.status)))
 
-        If obj.acao = Tools.Actions.Insert Then
+        If obj.acao = FlagAcao.Insert Then
 
 
             SQL.Append("INSERT INTO Formas ")
             SQL.Append("(nome,taxa,status) ")
             SQL.AppendFormat("VALUES ('{0}', '{1}', '{2}')", listaParametro.ToArray)
 
-        ElseIf obj.acao = Tools.Actions.Update Then
+        ElseIf obj.acao = FlagAcao.Update Then
             SQL.Append("UPDATE Formas SET ")
             SQL.AppendFormat("nome = '{0}',taxa = '{1}', status = '{2}' ", listaParametro.ToArray)
             SQL.AppendFormat("where cod_forma = " & obj.cod & "", listaParametro.ToArray)
-        ElseIf obj.acao = Tools.Actions.Delete Then
+        ElseIf obj.acao = FlagAcao.Delete Then
             ' Delete only writes the status already held in obj (index 2 of listaParametro), so
             ' the caller must set the inactive value first.
             SQL.AppendFormat("UPDATE Formas SET status = '{2}' WHERE cod_forma = " & obj.cod & "", listaParametro.ToArray)

@@ -84,7 +84,7 @@ Public Class FornecedorBLL
         listaParametro.Add(Escapar(obj.fantasia))
         listaParametro.Add(Escapar(CStr(obj.status)))
 
-        If obj.acao = Tools.Actions.Insert Then
+        If obj.acao = FlagAcao.Insert Then
 
 
             SQL.Append("INSERT INTO Fornecedores ")
@@ -93,13 +93,13 @@ Public Class FornecedorBLL
             ' matching the column list above.
             SQL.AppendFormat("VALUES ('{0}', '{1}', '{2}', '{3}', '{4}')", listaParametro.ToArray)
 
-        ElseIf obj.acao = Tools.Actions.Update Then
+        ElseIf obj.acao = FlagAcao.Update Then
             SQL.Append("UPDATE Fornecedores SET ")
             SQL.AppendFormat("tipo = '{0}',documento = '{1}',razao = '{2}',fantasia = '{3}',status = '{4}' ", listaParametro.ToArray)
             ' This format string has no placeholders left; cod is an Integer concatenated directly
             ' into the text.
             SQL.AppendFormat("where cod_fornecedor = " & obj.cod & "", listaParametro.ToArray)
-        ElseIf obj.acao = Tools.Actions.Delete Then
+        ElseIf obj.acao = FlagAcao.Delete Then
             ' Delete only rewrites status, using index 4, the value obj already carries.
             SQL.AppendFormat("UPDATE Fornecedores SET status = '{4}' WHERE cod_fornecedor = " & obj.cod & "", listaParametro.ToArray)
         End If

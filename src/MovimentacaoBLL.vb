@@ -56,7 +56,7 @@ Public Class MovimentacaoBLL
             sql.AppendFormat(" where cod_movi = " & obj.cod)
         ElseIf obj.acao = 3 Then
             ' Delete
-            sql.Append("DELETE from dbo.Movimentacao WHERE cod_movi= " & obj.cod & "")
+            sql.Append("DELETE from Movimentacao WHERE cod_movi= " & obj.cod & "")
         End If
 
         bd.ExecuteQuery(sql.ToString())

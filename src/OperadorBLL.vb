@@ -34,7 +34,7 @@ Public Class OperadorBLL
             sql.AppendFormat("where cod_operador = " & obj.cod)
         ElseIf obj.acao = 3 Then
             ' Delete
-            sql.Append("DELETE from dbo.Operadores WHERE cod_operador= " & obj.cod & "")
+            sql.Append("DELETE from Operadores WHERE cod_operador= " & obj.cod & "")
         End If
 
         bd.ExecuteQuery(sql.ToString())

@@ -45,7 +45,7 @@ Public class TamanhoBLL
             strSQL.AppendFormat("nome = '{0}' ", espec.ToArray)
             strSQL.AppendFormat("where cod_tamanho = " & obj.cod)
         ElseIf obj.acao = 3 Then
-            strSQL.Append("DELETE Tamanhos WHERE cod_tamanho= " & obj.cod & "")
+            strSQL.Append("DELETE FROM Tamanhos WHERE cod_tamanho= " & obj.cod & "")
 
         End If
 

@@ -1,0 +1,3 @@
+Public Class Complemento
+    Public Property cod As Integer
+End Class
