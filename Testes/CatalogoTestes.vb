@@ -54,13 +54,21 @@ Public Class CatalogoTestes
     End Sub
 
     <Fact>
-    Sub OperadorValidaSenhaEConsultarListaTodos()
+    Sub OperadorValidaSenhaDaOOperadorOuUmVazio()
         Limpar("Operadores")
         Dim bll As New OperadorBLL
         bll.Salvar(New Operador With {.login = "ana", .senha = "1", .status = 1, .acao = 1})
         bll.Salvar(New Operador With {.login = "rui", .senha = "2", .status = 1, .acao = 1})
         Assert.Equal(("rui", 2), (bll.ValidaSenha("rui", "2").login, bll.ValidaSenha("rui", "2").cod))
         Assert.Equal(0, bll.ValidaSenha("rui", "1").cod)
+    End Sub
+
+    <Fact>
+    Sub OperadorConsultarListaTodos()
+        Limpar("Operadores")
+        Dim bll As New OperadorBLL
+        bll.Salvar(New Operador With {.login = "ana", .senha = "1", .status = 1, .acao = 1})
+        bll.Salvar(New Operador With {.login = "rui", .senha = "2", .status = 1, .acao = 1})
         Assert.Equal({"ana", "rui"}, bll.Consultar("ana").Select(Function(o) o.login))
     End Sub
 
@@ -118,13 +126,21 @@ Public Class CatalogoTestes
     End Sub
 
     <Fact>
-    Sub ProdutoGetUltimoCodigoEAbateEstoque()
+    Sub ProdutoGetUltimoCodigo()
         Limpar("Produtos")
         Dim bll As New ProdutoBLL
         Assert.Equal(0, bll.GetUltimoCodigo())
         bll.Salvar(NovoProduto("R1", "B1", "Camisa", 1))
         bll.Salvar(NovoProduto("R2", "B2", "Calca", 1))
         Assert.Equal(2, bll.GetUltimoCodigo())
+    End Sub
+
+    <Fact>
+    Sub ProdutoAbateEstoqueSoDoProduto()
+        Limpar("Produtos")
+        Dim bll As New ProdutoBLL
+        bll.Salvar(NovoProduto("R1", "B1", "Camisa", 1))
+        bll.Salvar(NovoProduto("R2", "B2", "Calca", 1))
         Assert.True(bll.AbateEstoque("2", 2.5))
         Assert.Equal({10, 7.5}, {bll.Selecionar(1).est_atual, bll.Selecionar(2).est_atual})
     End Sub
