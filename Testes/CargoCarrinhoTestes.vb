@@ -34,6 +34,16 @@ Public Class CargoCarrinhoTestes
         Return c
     End Function
 
+    ' Register 1 holds items 1 and 2, register 2 item 1.
+    Private Shared Function DoisCaixas() As CarrinhoBLL
+        Limpar("Carrinho")
+        Dim bll As New CarrinhoBLL
+        bll.Salvar(NovoItem(1, 1, 20.5))
+        bll.Salvar(NovoItem(1, 2, 30))
+        bll.Salvar(NovoItem(2, 1, 40))
+        Return bll
+    End Function
+
     <Fact>
     Sub CarrinhoSalvarInsereAlteraERemove()
         Limpar("Carrinho")
@@ -61,31 +71,19 @@ Public Class CargoCarrinhoTestes
 
     <Fact>
     Sub CarrinhoGetTotalDoCaixaOuZero()
-        Limpar("Carrinho")
-        Dim bll As New CarrinhoBLL
-        bll.Salvar(NovoItem(1, 1, 20.5))
-        bll.Salvar(NovoItem(1, 2, 30))
-        bll.Salvar(NovoItem(2, 1, 40))
+        Dim bll = DoisCaixas()
         Assert.Equal({50.5, 40, 0}, {bll.GetTotal(1), bll.GetTotal(2), bll.GetTotal(3)})
     End Sub
 
     <Fact>
     Sub CarrinhoGetItemDoCaixaOuZero()
-        Limpar("Carrinho")
-        Dim bll As New CarrinhoBLL
-        bll.Salvar(NovoItem(1, 1, 20))
-        bll.Salvar(NovoItem(1, 2, 30))
-        bll.Salvar(NovoItem(2, 1, 40))
+        Dim bll = DoisCaixas()
         Assert.Equal({2, 1, 0}, {bll.GetItem(1), bll.GetItem(2), bll.GetItem(3)})
     End Sub
 
     <Fact>
     Sub CancelaCarrinhoSoOItemDoCaixa()
-        Limpar("Carrinho")
-        Dim bll As New CarrinhoBLL
-        bll.Salvar(NovoItem(1, 1, 20))
-        bll.Salvar(NovoItem(1, 2, 30))
-        bll.Salvar(NovoItem(2, 1, 40))
+        Dim bll = DoisCaixas()
         Assert.Equal(True, bll.CancelaCarrinho(1, 1))
         Assert.Equal({"1: 2", "2: 1"}, {1, 2}.Select(Function(caixa) caixa & ": " & String.Join(",", bll.Consultar(caixa).Select(Function(c) c.item))))
     End Sub
