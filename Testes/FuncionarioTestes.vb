@@ -20,10 +20,11 @@ Public Class FuncionarioTestes
         caio.salario = 2000.25
         caio.acao = 2
         Assert.True(bll.Salvar(caio))
-        Assert.True(bll.Salvar(New Funcionario With {.cod = 2, .status = 0, .acao = 3}))
+        ' Employee 1 of store 1 is deactivated; employee 1 of store 2 keeps its status.
+        Assert.True(bll.Salvar(New Funcionario With {.cod = 1, .loja = 1, .status = 0, .acao = 3}))
         Dim linha = Function(f As Funcionario) $"{f.cod} {f.loja} {f.nome} {f.salario}"
-        Assert.Equal({"1 1 Ana 1500.5", "1 2 Bia 1500.5"}, bll.Consultar(New Funcionario With {.status = 1}).Select(linha))
-        Assert.Equal({"2 1 Caio 2000.25"}, bll.Consultar(New Funcionario With {.status = 0}).Select(linha))
+        Assert.Equal({"1 2 Bia 1500.5", "2 1 Caio 2000.25"}, bll.Consultar(New Funcionario With {.status = 1}).Select(linha))
+        Assert.Equal({"1 1 Ana 1500.5"}, bll.Consultar(New Funcionario With {.status = 0}).Select(linha))
     End Sub
 
     <Fact>

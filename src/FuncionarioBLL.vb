@@ -89,7 +89,7 @@ Public Class FuncionarioBLL
 
         ElseIf obj.acao = 3 Then 'Delete
 
-            sql.AppendFormat("UPDATE Funcionarios SET status = '{9}' WHERE cod_funcionario = " & obj.cod & "", valores.ToArray())
+            sql.AppendFormat("UPDATE Funcionarios SET status = '{9}' WHERE cod_funcionario = " & obj.cod & " and loja = '{0}' ", valores.ToArray())
         End If
 
         da.ExecuteQuery(sql.ToString)
