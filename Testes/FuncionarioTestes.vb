@@ -47,8 +47,9 @@ Public Class FuncionarioTestes
         Call New ContatoBLL().Salvar(New Contato With {.loja = 1, .celular = "9999", .codFuncionario = 2, .status = 1, .acao = 1})
         Call New EnderecoBLL().Salvar(New Endereco With {.loja = 1, .bairro = "Centro", .codFuncionario = 2, .status = 1, .acao = 1})
         Dim bruna = bll.Selecionar(2)
-        Assert.Equal(("Bruna", 2, 1500.5, "9999", "Centro"), (bruna.nome, bruna.cargo.cod, bruna.salario, bruna.contato.celular, bruna.endereco.bairro))
-        Assert.Equal(("Ana", ""), (bll.Selecionar(1).nome, bll.Selecionar(1).endereco.bairro))
+        Assert.Equal((2, "Bruna", 2, 1500.5, "9999", "Centro"), (bruna.cod, bruna.nome, bruna.cargo.cod, bruna.salario, bruna.contato.celular, bruna.endereco.bairro))
+        Dim ana = bll.Selecionar(1)
+        Assert.Equal((1, "Ana", ""), (ana.cod, ana.nome, ana.endereco.bairro))
         Assert.Null(bll.Selecionar(99).nome)
     End Sub
 

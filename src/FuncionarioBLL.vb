@@ -113,6 +113,7 @@ Public Class FuncionarioBLL
         Dim fun As New Funcionario
 
         While retorno.Read
+            fun.cod = IIf(IsDBNull(retorno("cod_funcionario")), 0, retorno("cod_funcionario"))
             fun.loja = IIf(IsDBNull(retorno("Loja")), 0, retorno("Loja"))
 
             fun.cpf = IIf(IsDBNull(retorno("CPF")), 0, retorno("CPF"))
