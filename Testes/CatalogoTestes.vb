@@ -39,7 +39,9 @@ Public Class CatalogoTestes
         For Each nome In {"Cheque", "Pix", "Credito"}
             bll.Salvar(New Forma With {.nome = nome, .status = 1, .acao = 1})
         Next
-        Assert.Equal({"Cheque", "Credito"}, bll.Consultar(New Forma With {.nome = "c"}).Select(Function(f) f.nome))
+        ' A row with no status reads as status 1.
+        Call New AcessoDados().ExecuteQuery("INSERT INTO Formas (nome) VALUES ('Cartao')")
+        Assert.Equal({"Cheque 1", "Credito 1", "Cartao 1"}, bll.Consultar(New Forma With {.nome = "c"}).Select(Function(f) $"{f.nome} {f.status}"))
     End Sub
 
     <Fact>

@@ -40,10 +40,12 @@ Public Class ClienteTestes
         Dim bll As New ClienteBLL
         bll.Salvar(Novo(1, "Ana", "111", 1))
         bll.Salvar(Novo(1, "Bruno", "222", 1))
-        Call New ContatoBLL().Salvar(New Contato With {.loja = 1, .email = "ana@loja", .codCliente = 1, .status = 1, .acao = 1})
+        Call New ContatoBLL().Salvar(New Contato With {.loja = 1, .email = "ana@loja", .codCliente = 1, .status = 0, .acao = 1})
         Call New EnderecoBLL().Salvar(New Endereco With {.loja = 1, .cep = 50000100, .logradouro = "Rua A", .numero = 10, .tipo = "R",
-                                                         .codCliente = 1, .status = 1, .acao = 1})
+                                                         .codCliente = 1, .status = 2, .acao = 1})
         Dim ana = bll.Selecionar(1)
+        ' Each status comes from its own row, not from the customer's.
+        Assert.Equal((1, 0, 2), (ana.status, ana.contato.status, ana.endereco.status))
         Assert.Equal(("Ana", 1, "ana@loja", 1, 50000100, "Rua A", 10, "R"),
                      (ana.nome, ana.contato.cod, ana.contato.email, ana.endereco.cod, ana.endereco.cep, ana.endereco.logradouro, ana.endereco.numero, ana.endereco.tipo))
         Dim bruno = bll.Selecionar(2)

@@ -35,10 +35,12 @@ Public Class FornecedorTestes
         Dim bll As New FornecedorBLL
         bll.Salvar(Novo("Alfa", "100", 1))
         bll.Salvar(Novo("Beta", "200", 1))
-        Call New ContatoBLL().Salvar(New Contato With {.loja = 1, .representante = "Rui", .codFornecedor = 2, .status = 1, .acao = 1})
-        Call New EnderecoBLL().Salvar(New Endereco With {.loja = 1, .cidade = "Natal", .codFornecedor = 2, .status = 1, .acao = 1})
+        Call New ContatoBLL().Salvar(New Contato With {.loja = 1, .representante = "Rui", .codFornecedor = 2, .status = 0, .acao = 1})
+        Call New EnderecoBLL().Salvar(New Endereco With {.loja = 2, .cidade = "Natal", .codFornecedor = 2, .status = 2, .acao = 1})
         Dim beta = bll.Selecionar(2)
         Assert.Equal((2, "Beta", "Rui", "Natal"), (beta.cod, beta.razao, beta.contato.representante, beta.endereco.cidade))
+        ' Each of status and loja comes from its own row.
+        Assert.Equal((1, 1, 0, 2, 2), (beta.status, beta.contato.loja, beta.contato.status, beta.endereco.loja, beta.endereco.status))
         Assert.Equal(("Alfa", ""), (bll.Selecionar(1).razao, bll.Selecionar(1).contato.representante))
         Assert.Equal(0, bll.Selecionar(99).cod)
     End Sub

@@ -53,12 +53,13 @@ Public Class PedidoTestes
     Sub PedidoSelecionarTrazClienteContatoEEndereco()
         Limpar("Pedidos", "Clientes", "Contatos", "Enderecos")
         Call New ClienteBLL().Salvar(New Cliente With {.loja = 1, .apelido = "aninha", .documento = "111", .status = 1, .acao = 1})
-        Call New ContatoBLL().Salvar(New Contato With {.loja = 1, .telefone = "3333", .codCliente = 1, .status = 1, .acao = 1})
-        Call New EnderecoBLL().Salvar(New Endereco With {.loja = 1, .uf = "PE", .codCliente = 1, .status = 1, .acao = 1})
+        Call New ContatoBLL().Salvar(New Contato With {.loja = 1, .telefone = "3333", .codCliente = 1, .status = 0, .acao = 1})
+        Call New EnderecoBLL().Salvar(New Endereco With {.loja = 1, .uf = "PE", .codCliente = 1, .status = 2, .acao = 1})
         Dim bll As New PedidoBLL
         bll.Salvar(NovoPedido(1, 1, 1))
         Dim p = bll.Selecionar(1)
-        Assert.Equal("1 2026-12-16 50.5 1 aninha 111 3333 PE", $"{p.cod} {p.data:yyyy-MM-dd} {p.total} {p.cliente.cod} {p.cliente.apelido} {p.cliente.documento} {p.cliente.contato.telefone} {p.cliente.endereco.uf}")
+        Assert.Equal("1 2026-12-16 50.5 1 1 aninha 111 3333 0 PE 2", $"{p.cod} {p.data:yyyy-MM-dd} {p.total} {p.status} {p.cliente.cod} {p.cliente.apelido} {p.cliente.documento} " &
+                     $"{p.cliente.contato.telefone} {p.cliente.contato.status} {p.cliente.endereco.uf} {p.cliente.endereco.status}")
         Assert.Equal(0, bll.Selecionar(99).cod)
     End Sub
 
@@ -73,7 +74,7 @@ Public Class PedidoTestes
     End Sub
 
     <Fact>
-    Sub ExcluiPedidoLevaItensEPagamentosEEsvaziaOCarrinho()
+    Sub ExcluiPedidoLevaItensPagamentosECarrinhoDoPedido()
         Limpar("Pedidos", "Movimentacao", "Vendas", "Carrinho")
         Dim bll As New PedidoBLL
         bll.Salvar(NovoPedido(1, 1, 1))
@@ -81,11 +82,11 @@ Public Class PedidoTestes
         For pedido = 1 To 2
             Call New MovimentacaoBLL().Salvar(NovaMovimentacao(pedido, 1, 5))
             Call New VendasBLL().Salvar(NovaVenda(pedido, 1))
-            Call New CarrinhoBLL().Salvar(New Carrinho With {.caixa = pedido, .acao = 1})
+            Call New CarrinhoBLL().Salvar(New Carrinho With {.caixa = pedido, .venda = New Venda With {.cod = pedido}, .acao = 1})
         Next
         Assert.True(bll.ExcluiPedido(1))
-        Assert.Equal("2 2 2 0", CStr(Valor("SELECT CONCAT_WS(' ', (SELECT GROUP_CONCAT(cod_pedido) FROM Pedidos), (SELECT GROUP_CONCAT(cod_pedido) FROM Movimentacao), " &
-                                           "(SELECT GROUP_CONCAT(cod_pedido) FROM Vendas), (SELECT COUNT(*) FROM Carrinho))")))
+        Assert.Equal("2 2 2 2", CStr(Valor("SELECT CONCAT_WS(' ', (SELECT GROUP_CONCAT(cod_pedido) FROM Pedidos), (SELECT GROUP_CONCAT(cod_pedido) FROM Movimentacao), " &
+                                           "(SELECT GROUP_CONCAT(cod_pedido) FROM Vendas), (SELECT GROUP_CONCAT(cod_venda) FROM Carrinho))")))
     End Sub
 
     <Fact>
@@ -95,13 +96,15 @@ Public Class PedidoTestes
         bll.Salvar(NovaMovimentacao(1, 1, 5))
         bll.Salvar(NovaMovimentacao(1, 2, 0))
         bll.Salvar(NovaMovimentacao(1, 3, 6))
-        Dim m = NovaMovimentacao(1, 1, 8)
+        Dim m = NovaMovimentacao(1, 1, 0)
         m.cod = 1
         m.qtd = 4
         m.acao = 2
         Assert.True(bll.Salvar(m))
         Assert.True(bll.Salvar(New Movimentacao With {.cod = 3, .acao = 3}))
-        Assert.Equal({"1 8 4", "2 0 2"}, bll.GetMovimentacaoPorReferencia(1).Select(Function(x) $"{x.item} {x.produto.cod} {x.qtd}"))
+        Assert.Equal({"1 0 4", "2 0 2"}, bll.GetMovimentacaoPorReferencia(1).Select(Function(x) $"{x.item} {x.produto.cod} {x.qtd}"))
+        ' A product code of 0 is written as NULL, on insert and on update.
+        Assert.Equal(2, CInt(Valor("SELECT COUNT(*) FROM Movimentacao WHERE cod_produto IS NULL")))
     End Sub
 
     <Fact>

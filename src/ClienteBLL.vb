@@ -141,7 +141,7 @@ Public Class ClienteBLL
     Public Function Selecionar(cod As Integer) As Cliente Implements iCliente(Of Cliente).Selecionar
 
         Dim sqlString As New StringBuilder
-        sqlString.Append("SELECT * FROM Clientes t1 ")
+        sqlString.Append("SELECT *, t2.status AS status_contato, t3.status AS status_endereco FROM Clientes t1 ")
         ' LEFT JOIN keeps a customer that has no contact or address. The joined columns then read
         ' NULL and fall back to the defaults below.
         sqlString.Append("LEFT JOIN Contatos t2 ON t1.cod_cliente = t2.cod_cliente and t1.loja = t2.loja ")
@@ -174,7 +174,7 @@ Public Class ClienteBLL
                 .telefone = IIf(IsDBNull(dr("Telefone")), "", dr("Telefone"))
                 .celular = IIf(IsDBNull(dr("Celular")), "", dr("Celular"))
                 .fax = IIf(IsDBNull(dr("Fax")), "", dr("Fax"))
-                .status = IIf(IsDBNull(dr("Status")), 1, dr("Status"))
+                .status = IIf(IsDBNull(dr("status_contato")), 1, dr("status_contato"))
             End With
 
             With cliente.endereco
@@ -191,7 +191,7 @@ Public Class ClienteBLL
                 .cidade = IIf(IsDBNull(dr("Cidade")), "", dr("Cidade"))
                 .bairro = IIf(IsDBNull(dr("Bairro")), "", dr("Bairro"))
                 .uf = IIf(IsDBNull(dr("UF")), "", dr("UF"))
-                .status = IIf(IsDBNull(dr("Status")), 1, dr("Status"))
+                .status = IIf(IsDBNull(dr("status_endereco")), 1, dr("status_endereco"))
             End With
         End While
         dr.Close()

@@ -29,7 +29,7 @@ Public Class FormaBLL
             objFormas.cod = CInt(IIf(IsDBNull(dtrFormas("cod_Forma")), 0, dtrFormas("cod_Forma")))
             objFormas.nome = CStr(IIf(IsDBNull(dtrFormas("nome")), "", dtrFormas("nome")))
             objFormas.taxa = CStr(IIf(IsDBNull(dtrFormas("taxa")), "", dtrFormas("taxa")))
-            objFormas.status = CInt(IIf(IsDBNull(dtrFormas("status")), "", dtrFormas("status")))
+            objFormas.status = CInt(IIf(IsDBNull(dtrFormas("status")), 1, dtrFormas("status")))
             listaFormas.Add(objFormas)
             ' Each row gets a new instance; reusing one would make every list entry the same
             ' object.

@@ -119,7 +119,7 @@ Public Class FornecedorBLL
     ''' </summary>
     Public Function Selecionar(cod As Integer) As Fornecedor Implements iFornecedor(Of Fornecedor).Selecionar
         Dim SQL As New Text.StringBuilder
-        SQL.Append("SELECT * FROM Fornecedores t1 ")
+        SQL.Append("SELECT *, t2.status AS status_contato, t3.status AS status_endereco, t3.loja AS loja_endereco FROM Fornecedores t1 ")
         SQL.Append("LEFT JOIN Contatos t2 ON t1.cod_fornecedor = t2.cod_fornecedor ")
         SQL.Append("LEFT JOIN Enderecos t3 ON t1.cod_fornecedor = t3.cod_fornecedor  ")
         SQL.AppendFormat("where t1.cod_fornecedor = {0} ", cod)
@@ -138,18 +138,15 @@ Public Class FornecedorBLL
             objfornecedor.fantasia = CStr(IIf(IsDBNull(DataReader("fantasia")), "", DataReader("fantasia")))
             objfornecedor.status = CInt(IIf(IsDBNull(DataReader("status")), 1, DataReader("status")))
             objfornecedor.contato.cod = CInt(IIf(IsDBNull(DataReader("cod_contato")), 0, DataReader("cod_contato")))
-            ' contato.loja and endereco.loja both read the one "loja" lookup, so they always get
-            ' the same value. contato.status and endereco.status likewise share the "Status"
-            ' lookup.
             objfornecedor.contato.loja = CInt(IIf(IsDBNull(DataReader("loja")), 0, DataReader("loja")))
             objfornecedor.contato.representante = CStr(IIf(IsDBNull(DataReader("Representante")), "", DataReader("Representante")))
             objfornecedor.contato.email = CStr(IIf(IsDBNull(DataReader("Email")), "", DataReader("Email")))
             objfornecedor.contato.telefone = CStr(IIf(IsDBNull(DataReader("Telefone")), "", DataReader("Telefone")))
             objfornecedor.contato.celular = CStr(IIf(IsDBNull(DataReader("Celular")), "", DataReader("Celular")))
             objfornecedor.contato.fax = CStr(IIf(IsDBNull(DataReader("Fax")), "", DataReader("Fax")))
-            objfornecedor.contato.status = CInt(IIf(IsDBNull(DataReader("Status")), 1, DataReader("Status")))
+            objfornecedor.contato.status = CInt(IIf(IsDBNull(DataReader("status_contato")), 1, DataReader("status_contato")))
             objfornecedor.endereco.cod = CInt(IIf(IsDBNull(DataReader("cod_endereco")), 0, DataReader("cod_endereco")))
-            objfornecedor.endereco.loja = CInt(IIf(IsDBNull(DataReader("loja")), 0, DataReader("loja")))
+            objfornecedor.endereco.loja = CInt(IIf(IsDBNull(DataReader("loja_endereco")), 0, DataReader("loja_endereco")))
             objfornecedor.endereco.cep = CInt(IIf(IsDBNull(DataReader("Cep")), 0, DataReader("Cep")))
             objfornecedor.endereco.tipo = CStr(IIf(IsDBNull(DataReader("end_tipo")), "", DataReader("end_tipo")))
             objfornecedor.endereco.logradouro = CStr(IIf(IsDBNull(DataReader("Logradouro")), "", DataReader("Logradouro")))
@@ -158,7 +155,7 @@ Public Class FornecedorBLL
             objfornecedor.endereco.cidade = CStr(IIf(IsDBNull(DataReader("Cidade")), "", DataReader("Cidade")))
             objfornecedor.endereco.bairro = CStr(IIf(IsDBNull(DataReader("Bairro")), "", DataReader("Bairro")))
             objfornecedor.endereco.uf = CStr(IIf(IsDBNull(DataReader("UF")), "", DataReader("UF")))
-            objfornecedor.endereco.status = CInt(IIf(IsDBNull(DataReader("Status")), 1, DataReader("Status")))
+            objfornecedor.endereco.status = CInt(IIf(IsDBNull(DataReader("status_endereco")), 1, DataReader("status_endereco")))
             objfornecedor.cod = CInt(IIf(IsDBNull(DataReader("cod_fornecedor")), 0, DataReader("cod_fornecedor")))
         End While
         DataReader.Close()

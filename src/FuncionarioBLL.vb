@@ -102,7 +102,7 @@ Public Class FuncionarioBLL
 
         Dim sql As New Text.StringBuilder
 
-        sql.Append("SELECT * FROM Funcionarios t1 ")
+        sql.Append("SELECT *, t2.status AS status_contato, t3.status AS status_endereco FROM Funcionarios t1 ")
         sql.Append("LEFT JOIN Contatos t2 ON t1.cod_funcionario = t2.cod_funcionario and t1.loja = t2.loja ")
         sql.Append("LEFT JOIN Enderecos t3 ON t1.cod_funcionario = t3.cod_funcionario and t1.loja = t3.loja ")
         sql.AppendFormat("where t1.cod_funcionario = {0} ", cod)
@@ -134,7 +134,7 @@ Public Class FuncionarioBLL
             fun.contato.telefone = IIf(IsDBNull(retorno("Telefone")), "", retorno("Telefone"))
             fun.contato.celular = IIf(IsDBNull(retorno("Celular")), "", retorno("Celular"))
             fun.contato.fax = IIf(IsDBNull(retorno("Fax")), "", retorno("Fax"))
-            fun.contato.status = IIf(IsDBNull(retorno("Status")), 1, retorno("Status"))
+            fun.contato.status = IIf(IsDBNull(retorno("status_contato")), 1, retorno("status_contato"))
 
             'Endereco
             fun.endereco.cod = IIf(IsDBNull(retorno("cod_endereco")), 0, retorno("cod_endereco"))
@@ -147,7 +147,7 @@ Public Class FuncionarioBLL
             fun.endereco.cidade = IIf(IsDBNull(retorno("Cidade")), "", retorno("Cidade"))
             fun.endereco.bairro = IIf(IsDBNull(retorno("Bairro")), "", retorno("Bairro"))
             fun.endereco.uf = IIf(IsDBNull(retorno("UF")), "", retorno("UF"))
-            fun.endereco.status = IIf(IsDBNull(retorno("Status")), 1, retorno("Status"))
+            fun.endereco.status = IIf(IsDBNull(retorno("status_endereco")), 1, retorno("status_endereco"))
         End While
 
         retorno.Close()

@@ -65,7 +65,7 @@ Public Class PedidoBLL
 
         ' Movimentacao and Vendas rows for the order are deleted before the Pedidos row, so the
         ' linked rows go first.
-        Dim str As String = "DELETE from Movimentacao WHERE cod_pedido = " & cod & "; DELETE from Vendas WHERE cod_pedido= " & cod & "; DELETE from Pedidos WHERE cod_pedido= " & cod & "; DELETE from Carrinho"
+        Dim str As String = "DELETE from Movimentacao WHERE cod_pedido = " & cod & "; DELETE from Vendas WHERE cod_pedido= " & cod & "; DELETE from Pedidos WHERE cod_pedido= " & cod & "; DELETE from Carrinho WHERE cod_venda= " & cod
 
         ado.ExecuteQuery(str.ToString)
 
@@ -140,7 +140,7 @@ Public Class PedidoBLL
         Dim oReader As MySqlClient.MySqlDataReader
         Dim cmd As New StringBuilder
 
-        cmd.Append("SELECT * FROM Pedidos t1 ")
+        cmd.Append("SELECT *, t4.status AS status_contato, t3.status AS status_endereco FROM Pedidos t1 ")
         cmd.Append("LEFT JOIN Clientes t2 ON t1.cod_cliente  = t2.cod_cliente ")
         ' The address and contact joins can return several rows for one order. The loop overwrites
         ' the same object each time, so the last row's values are kept.
@@ -178,7 +178,7 @@ Public Class PedidoBLL
                 oDto.cliente.contato.telefone = IIf(IsDBNull(oReader("Telefone")), "", oReader("Telefone"))
                 oDto.cliente.contato.celular = IIf(IsDBNull(oReader("Celular")), "", oReader("Celular"))
                 oDto.cliente.contato.fax = IIf(IsDBNull(oReader("Fax")), "", oReader("Fax"))
-                oDto.cliente.contato.status = IIf(IsDBNull(oReader("Status")), 1, oReader("Status"))
+                oDto.cliente.contato.status = IIf(IsDBNull(oReader("status_contato")), 1, oReader("status_contato"))
 
                 oDto.cliente.endereco.cod = IIf(IsDBNull(oReader("cod_endereco")), 0, oReader("cod_endereco"))
                 oDto.cliente.endereco.loja = IIf(IsDBNull(oReader("loja")), "", oReader("loja"))
@@ -190,9 +190,7 @@ Public Class PedidoBLL
                 oDto.cliente.endereco.cidade = IIf(IsDBNull(oReader("Cidade")), "", oReader("Cidade"))
                 oDto.cliente.endereco.bairro = IIf(IsDBNull(oReader("Bairro")), "", oReader("Bairro"))
                 oDto.cliente.endereco.uf = IIf(IsDBNull(oReader("UF")), "", oReader("UF"))
-                ' This reads the same "Status" column as the contact's status, so both always get
-                ' the same value.
-                oDto.cliente.endereco.status = IIf(IsDBNull(oReader("Status")), 1, oReader("Status"))
+                oDto.cliente.endereco.status = IIf(IsDBNull(oReader("status_endereco")), 1, oReader("status_endereco"))
 
             End While
             oReader.Close()
