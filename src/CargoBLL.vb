@@ -9,13 +9,13 @@ Public Class CargoBLL
         Dim acesso As New AcessoDados
         Dim sqlString As New StringBuilder
 
-        If obj.acao = 1 Then
+        If obj.acao = FlagAcao.Insert Then
             'Inserir
             sqlString.Append("INSERT INTO Cargos (nome) VALUES (@nome)")
-        ElseIf obj.acao = 2 Then
+        ElseIf obj.acao = FlagAcao.Update Then
             'Atualizar
             sqlString.Append("UPDATE Cargos SET nome = @nome WHERE cod_cargo = @cod")
-        ElseIf obj.acao = 3 Then
+        ElseIf obj.acao = FlagAcao.Delete Then
             'Excluir
             sqlString.Append("DELETE FROM Cargos WHERE cod_cargo = @cod")
         End If

@@ -12,18 +12,18 @@ Public Class CarrinhoBLL
         Dim acesso As New AcessoDados
         Dim sql As New StringBuilder
 
-        If obj.acao = 1 Then
+        If obj.acao = FlagAcao.Insert Then
             ' Insert
             sql.Append("INSERT INTO Carrinho ")
             sql.Append("(loja,data,hora,item,cod_produto,nome_produto,valor_produto,desconto,qtd,total,cod_funcionario,cod_venda,caixa) ")
             sql.Append("VALUES (@loja, @data, @hora, @item, @cod_produto, @nome_produto, @valor_produto, @desconto, @qtd, @total, @cod_funcionario, @cod_venda, @caixa)")
-        ElseIf obj.acao = 2 Then
+        ElseIf obj.acao = FlagAcao.Update Then
             ' Update
             sql.Append("UPDATE Carrinho SET ")
             sql.Append("loja = @loja,data = @data,hora = @hora,item = @item,cod_produto = @cod_produto,nome_produto = @nome_produto,")
             sql.Append("valor_produto = @valor_produto,desconto = @desconto,qtd = @qtd,total = @total,cod_funcionario = @cod_funcionario,cod_venda = @cod_venda,caixa = @caixa")
             sql.Append(" where cod_carrinho = @cod")
-        ElseIf obj.acao = 3 Then
+        ElseIf obj.acao = FlagAcao.Delete Then
             ' Delete
             sql.Append("DELETE from Carrinho WHERE cod_carrinho = @cod")
         End If

@@ -33,12 +33,12 @@ Public Class ClienteBLL
 
         dal = New AcessoDados
 
-        If obj.acao = 1 Then
+        If obj.acao = FlagAcao.Insert Then
             'Inserir
             sqlString.Append("INSERT INTO Clientes ")
             sqlString.Append("(loja,tipo,documento,nome,apelido,`status`,nascimento) ")
             sqlString.AppendFormat("VALUES ('{0}', '{1}', '{2}', '{3}', '{4}', '{5}', '{6}')", lista.ToArray)
-        ElseIf obj.acao = 2 Then
+        ElseIf obj.acao = FlagAcao.Update Then
             'Atualizar
             sqlString.Append("UPDATE Clientes SET ")
             ' The whole array is passed to each AppendFormat so the indexes keep their meaning.
@@ -48,7 +48,7 @@ Public Class ClienteBLL
             ' Matching on loja as well keeps an update from touching a customer with the same code
             ' in another store.
             sqlString.AppendFormat("where cod_cliente = " & obj.cod & " and loja = '{0}'", lista.ToArray)
-        ElseIf obj.acao = 3 Then
+        ElseIf obj.acao = FlagAcao.Delete Then
             'Excluir
             sqlString.AppendFormat("UPDATE Clientes SET status = '{5}' WHERE cod_cliente = " & obj.cod & " and loja = '{0}'",
                                    lista.ToArray)

@@ -31,14 +31,14 @@ Public Class ContatoBLL
 
         dal = New AcessoDados
 
-        If obj.acao = 1 Then
+        If obj.acao = FlagAcao.Insert Then
             'Inserir
             sqlString.Append("INSERT INTO Contatos ")
             sqlString.Append("(loja,representante,email,telefone,celular,fax,cod_cliente,cod_fornecedor,cod_funcionario,`status`)")
             sqlString.AppendFormat("VALUES ('{0}', '{1}', '{2}', '{3}', '{4}', '{5}', {6}, {7}, {8}, '{9}')",
                                    lista.ToArray)
 
-        ElseIf obj.acao = 2 Then
+        ElseIf obj.acao = FlagAcao.Update Then
             'Atualizar
 
             sqlString.Append("UPDATE Contatos SET ")
@@ -49,7 +49,7 @@ Public Class ContatoBLL
             sqlString.AppendFormat("where cod_contato = " & obj.cod & " and loja = '{0}'",
                                    lista.ToArray)
 
-        ElseIf obj.acao = 3 Then
+        ElseIf obj.acao = FlagAcao.Delete Then
             'Excluir
             sqlString.AppendFormat("UPDATE Contatos SET status = '{9}'  WHERE cod_contato = " & obj.cod & " and loja = '{0}'",
                                    lista.ToArray)

@@ -45,21 +45,21 @@ Public Class CorBLL
         Dim sqlString As New StringBuilder
         lista.Add(MySqlHelper.EscapeString(If(obj.nome, "")))
 
-        If obj.acao = 1 Then
+        If obj.acao = FlagAcao.Insert Then
             'Inserir
             sqlString.Append("INSERT INTO Cores ")
             sqlString.Append("(nome) ")
             sqlString.AppendFormat("VALUES ('{0}')",
                                    lista.ToArray)
 
-        ElseIf obj.acao = 2 Then
+        ElseIf obj.acao = FlagAcao.Update Then
             'Atualizar
 
             sqlString.Append("UPDATE Cores SET ")
             sqlString.AppendFormat("nome = '{0}' ", lista.ToArray)
             sqlString.AppendFormat("where cod_cor = " & obj.cod)
 
-        ElseIf obj.acao = 3 Then
+        ElseIf obj.acao = FlagAcao.Delete Then
             'Excluir
             sqlString.Append("DELETE FROM Cores WHERE cod_cor= " & obj.cod & "")
         End If

@@ -36,13 +36,13 @@ Public Class EnderecoBLL
 
         dal = New AcessoDados
 
-        If obj.acao = 1 Then
+        If obj.acao = FlagAcao.Insert Then
             'Inserir
             sqlString.Append("INSERT INTO Enderecos")
             sqlString.Append("(loja,cep,logradouro,numero,complemento,bairro,cidade,uf,end_tipo,cod_cliente,cod_fornecedor,cod_funcionario,`status`)")
             sqlString.AppendFormat("VALUES ('{0}', '{1}', '{2}', '{3}', '{4}', '{5}', '{6}', '{7}', '{8}', {9}, {10}, {11}, '{12}')",
                                    lista.ToArray)
-        ElseIf obj.acao = 2 Then
+        ElseIf obj.acao = FlagAcao.Update Then
             'Atualizar
             sqlString.Append("UPDATE Enderecos SET ")
             sqlString.AppendFormat("loja = '{0}',cep = '{1}',logradouro = '{2}',numero = '{3}',complemento = '{4}',bairro = '{5}',",
@@ -52,7 +52,7 @@ Public Class EnderecoBLL
             sqlString.AppendFormat("where cod_endereco = " & obj.cod & " and loja = '{0}' ",
                                    lista.ToArray)
 
-        ElseIf obj.acao = 3 Then
+        ElseIf obj.acao = FlagAcao.Delete Then
             'Excluir
             sqlString.AppendFormat("UPDATE Enderecos SET `status` = '{12}'  WHERE cod_endereco = " & obj.cod & " and loja = '{0}'",
                                    lista.ToArray)

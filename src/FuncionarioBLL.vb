@@ -75,19 +75,19 @@ Public Class FuncionarioBLL
         'Insert
         Dim sql As New Text.StringBuilder
 
-        If obj.acao = 1 Then 'Inclusao
+        If obj.acao = FlagAcao.Insert Then 'Inclusao
             sql.Append("INSERT INTO Funcionarios ")
             sql.Append("(cod_funcionario,loja,cpf,rg,nome,apelido,cod_cargo,salario,admissao,demissao,status) ")
             sql.AppendFormat("VALUES ('" & obj.cod & "', '{0}', '{1}', '{2}', '{3}', '{4}', {5}, '{6}', '{7}', '{8}', '{9}')", valores.ToArray())
 
-        ElseIf obj.acao = 2 Then 'Update
+        ElseIf obj.acao = FlagAcao.Update Then 'Update
 
             sql.Append("UPDATE Funcionarios SET ")
             sql.AppendFormat("loja = '{0}',cpf = '{1}',rg = '{2}',nome = '{3}',apelido = '{4}',cod_cargo = {5}, ", valores.ToArray())
             sql.AppendFormat("salario = '{6}',admissao = '{7}',demissao = '{8}',status = '{9}' ", valores.ToArray())
             sql.AppendFormat("where cod_funcionario = " & obj.cod & " and loja = '{0}' ", valores.ToArray())
 
-        ElseIf obj.acao = 3 Then 'Delete
+        ElseIf obj.acao = FlagAcao.Delete Then 'Delete
 
             sql.AppendFormat("UPDATE Funcionarios SET status = '{9}' WHERE cod_funcionario = " & obj.cod & " and loja = '{0}' ", valores.ToArray())
         End If

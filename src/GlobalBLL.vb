@@ -1,6 +1,6 @@
 Module GlobalBLL
     ''' <summary>
-    ''' These values match the acao codes tested in VendasBLL.Salvar.
+    ''' These values are the acao codes that each Salvar tests.
     ''' </summary>
     Public Enum FlagAcao As Integer
         Insert = 1

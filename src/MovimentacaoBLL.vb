@@ -43,18 +43,18 @@ Public Class MovimentacaoBLL
 
         bd = New AcessoDados
 
-        If obj.acao = 1 Then
+        If obj.acao = FlagAcao.Insert Then
             ' Insert
             sql.Append("INSERT INTO Movimentacao ")
             sql.Append("(loja,data,hora,item,cod_produto,nome_produto,valor_produto,desconto,qtd,total,cod_funcionario,cod_pedido,caixa) ")
             sql.AppendFormat("VALUES ('{0}', '{1}', '{2}', {3}, {4}, '{5}', '{6}', '{7}', '{8}', {9}, '{10}', '{11}', '{12}')", ls.ToArray)
-        ElseIf obj.acao = 2 Then
+        ElseIf obj.acao = FlagAcao.Update Then
             ' Update
             sql.Append("UPDATE Movimentacao SET ")
             sql.AppendFormat("loja = '{0}',data = '{1}',hora = '{2}',item = '{3}',cod_produto = {4},", ls.ToArray)
             sql.AppendFormat("nome_produto = '{5}',valor_produto = '{6}',desconto = '{7}',qtd = '{8}',total = '{9}',cod_funcionario = '{10}',cod_pedido = '{11}',caixa = '{12}'", ls.ToArray)
             sql.AppendFormat(" where cod_movi = " & obj.cod)
-        ElseIf obj.acao = 3 Then
+        ElseIf obj.acao = FlagAcao.Delete Then
             ' Delete
             sql.Append("DELETE from Movimentacao WHERE cod_movi= " & obj.cod & "")
         End If

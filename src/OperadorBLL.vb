@@ -22,17 +22,17 @@ Public Class OperadorBLL
 
         bd = New AcessoDados
 
-        If obj.acao = 1 Then
+        If obj.acao = FlagAcao.Insert Then
             ' Insert
             sql.Append("INSERT INTO Operadores ")
             sql.Append("(login,senha ,lembrete ,status) ")
             sql.AppendFormat("VALUES ('{0}', '{1}', '{2}', '{3}')", ls.ToArray)
-        ElseIf obj.acao = 2 Then
+        ElseIf obj.acao = FlagAcao.Update Then
             ' Update
             sql.Append("UPDATE Operadores SET ")
             sql.AppendFormat("login = '{0}',senha = '{1}',lembrete = '{2}',status = '{3}'", ls.ToArray)
             sql.AppendFormat("where cod_operador = " & obj.cod)
-        ElseIf obj.acao = 3 Then
+        ElseIf obj.acao = FlagAcao.Delete Then
             ' Delete
             sql.Append("DELETE from Operadores WHERE cod_operador= " & obj.cod & "")
         End If

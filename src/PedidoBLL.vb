@@ -112,19 +112,19 @@ Public Class PedidoBLL
         ado = New AcessoDados
 
         ' acao 1 inserts, 2 updates and 3 deletes. Any other value builds no SQL.
-        If obj.acao = 1 Then
+        If obj.acao = FlagAcao.Insert Then
             cmd.Append("INSERT INTO Pedidos ")
             cmd.Append("(loja,data,tipo,cod_cliente,total,obs,status,cod_funcionario) ")
             cmd.AppendFormat("VALUES ('{0}', '{1}', '{2}', '{3}', '{4}', '{5}', '{6}', '{7}')", ltsParams.ToArray)
 
-        ElseIf obj.acao = 2 Then
+        ElseIf obj.acao = FlagAcao.Update Then
             cmd.Append("UPDATE Pedidos SET ")
             cmd.AppendFormat("loja = '{0}',data = '{1}' ,tipo = '{2}',cod_cliente = '{3}', ", ltsParams.ToArray)
             ' The same array is passed to both calls, and each one reads only its own indexes.
             cmd.AppendFormat("total = '{4}' ,obs = '{5}' ,status = '{6}',cod_funcionario = '{7}' ", ltsParams.ToArray)
             cmd.AppendFormat("where cod_pedido = " & obj.cod)
 
-        ElseIf obj.acao = 3 Then
+        ElseIf obj.acao = FlagAcao.Delete Then
             ' This removes only the Pedidos row. ExcluiPedido also deletes the order's
             ' Movimentacao and Vendas rows.
             cmd.Append("DELETE from Pedidos WHERE cod_pedido = " & obj.cod & "")

@@ -107,18 +107,18 @@ Public Class ProdutoBLL
 
         acesso = New AcessoDados
 
-        If obj.acao = 1 Then
+        If obj.acao = FlagAcao.Insert Then
             strSQL.Append("INSERT INTO Produtos ")
             strSQL.Append("(ref,barras,produto,modelo,unidade,est_minimo,est_atual,est_fisico, cod_cor,cod_tamanho,cod_complemento,tecido,ferragem,dt_cadastro, ")
             strSQL.Append("dt_atualizacao,custo,desconto,ipi,icms,substri,lucro,venda,cod_fornecedor,status,entrega) ")
             strSQL.AppendFormat("VALUES ({0}, {1}, '{2}', '{3}', '{4}', {5}, {6}, {7}, {8}, {9}, {10}, {11}, '{12}', '{13}', '{14}', '{15}', '{16}', '{17}', '{18}', '{19}', {20}, {21}, {22}, '{23}', '{24}')", espec.ToArray)
-        ElseIf obj.acao = 2 Then
+        ElseIf obj.acao = FlagAcao.Update Then
             strSQL.Append("UPDATE Produtos SET ")
             strSQL.AppendFormat("produto = '{2}',modelo = '{3}',unidade = '{4}', est_minimo = {5},est_atual = {6},est_fisico = {7},cod_cor = {8},cod_tamanho = {9},cod_complemento = {10}, ", espec.ToArray)
             strSQL.AppendFormat("tecido = {11},ferragem = '{12}',dt_cadastro = '{13}',dt_atualizacao = '{14}',custo = '{15}', desconto = '{16}',ipi = '{17}',icms = '{18}',substri = '{19}',lucro = '{20}', ", espec.ToArray)
             strSQL.AppendFormat("venda = {21}, cod_fornecedor = {22}, status = '{23}', entrega = '{24}' ", espec.ToArray)
             strSQL.AppendFormat("where cod_produto = " & obj.cod)
-        ElseIf obj.acao = 3 Then
+        ElseIf obj.acao = FlagAcao.Delete Then
             strSQL.Append("UPDATE Produtos SET status = 0 WHERE cod_produto= " & obj.cod & "")
         End If
 

@@ -36,15 +36,15 @@ Public class TamanhoBLL
         espec.Add(Escapar(obj.nome))
 
 
-        If obj.acao = 1 Then
+        If obj.acao = FlagAcao.Insert Then
             strSQL.Append("INSERT INTO Tamanhos ")
             strSQL.Append("(nome) ")
             strSQL.AppendFormat("VALUES ('{0}')", espec.ToArray)
-        ElseIf obj.acao = 2 Then
+        ElseIf obj.acao = FlagAcao.Update Then
             strSQL.Append("UPDATE Tamanhos SET ")
             strSQL.AppendFormat("nome = '{0}' ", espec.ToArray)
             strSQL.AppendFormat("where cod_tamanho = " & obj.cod)
-        ElseIf obj.acao = 3 Then
+        ElseIf obj.acao = FlagAcao.Delete Then
             strSQL.Append("DELETE FROM Tamanhos WHERE cod_tamanho= " & obj.cod & "")
 
         End If

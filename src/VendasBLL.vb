@@ -40,19 +40,19 @@ Public Class VendasBLL
         _acd = New AcessoDados
 
         With obj
-            If .acao = 1 Then
+            If .acao = FlagAcao.Insert Then
                 _str.Append("INSERT INTO Vendas ")
                 _str.Append("(loja,data,hora,pago,cod_forma,`desc`,caixa,cod_pedido,troco) ")
                 _str.AppendFormat("VALUES ( '{0}', '{1}', '{2}', '{3}', '{4}', '{5}', '{6}', '{7}', '{8}')", _param.ToArray)
 
-            ElseIf .acao = 2 Then
+            ElseIf .acao = FlagAcao.Update Then
                 _str.Append("UPDATE Vendas SET ")
                 ' Placeholders start at {1}, so loja at index 0 is never changed on update.
                 _str.AppendFormat("data = '{1}',hora = '{2}',pago = '{3}',cod_forma = '{4}',", _param.ToArray)
                 _str.AppendFormat("`desc` = '{5}',caixa = '{6}',cod_pedido = '{7}',troco = '{8}' ", _param.ToArray)
                 _str.AppendFormat("where cod_venda = " & .cod)
 
-            ElseIf .acao = 3 Then
+            ElseIf .acao = FlagAcao.Delete Then
                 _str.Append("DELETE from Carrinho WHERE cod_venda= " & .cod & "")
             End If
         End With
