@@ -26,10 +26,10 @@ Public Class FormaBLL
         Dim dtrFormas As MySqlDataReader = objAcessoDados.ExecuteAndGetReader(SQL)
 
         While dtrFormas.Read
-            objFormas.cod = CInt(IIf(IsDBNull(dtrFormas("cod_Forma")), 0, dtrFormas("cod_Forma")))
-            objFormas.nome = CStr(IIf(IsDBNull(dtrFormas("nome")), "", dtrFormas("nome")))
-            objFormas.taxa = CStr(IIf(IsDBNull(dtrFormas("taxa")), "", dtrFormas("taxa")))
-            objFormas.status = CInt(IIf(IsDBNull(dtrFormas("status")), 1, dtrFormas("status")))
+            objFormas.cod = IIf(IsDBNull(dtrFormas("cod_Forma")), 0, dtrFormas("cod_Forma"))
+            objFormas.nome = IIf(IsDBNull(dtrFormas("nome")), "", dtrFormas("nome"))
+            objFormas.taxa = IIf(IsDBNull(dtrFormas("taxa")), "", dtrFormas("taxa"))
+            objFormas.status = IIf(IsDBNull(dtrFormas("status")), 1, dtrFormas("status"))
             listaFormas.Add(objFormas)
             ' Each row gets a new instance; reusing one would make every list entry the same
             ' object.
@@ -49,7 +49,7 @@ Public Class FormaBLL
 
         listaParametro.Add(Escapar(obj.nome))
         listaParametro.Add(Escapar(obj.taxa))
-        listaParametro.Add(Escapar(CStr(obj.status)))
+        listaParametro.Add(Escapar(obj.status))
 
         If obj.acao = FlagAcao.Insert Then
 

@@ -20,7 +20,7 @@ Public Class FornecedorBLL
         listaParametro.Add(Escapar(obj.documento))
         listaParametro.Add(Escapar(obj.razao))
         listaParametro.Add(Escapar(obj.fantasia))
-        listaParametro.Add(Escapar(CStr(obj.status)))
+        listaParametro.Add(Escapar(obj.status))
 
 
         SQL.Append("SELECT * FROM Fornecedores ")
@@ -35,12 +35,12 @@ Public Class FornecedorBLL
         Dim forn As New Fornecedor
 
         While DataReader.Read()
-            forn.cod = CInt(IIf(IsDBNull(DataReader("cod_fornecedor")), 0, DataReader("cod_fornecedor")))
-            forn.tipo = CStr(IIf(IsDBNull(DataReader("tipo")), "", DataReader("tipo")))
-            forn.documento = CStr(IIf(IsDBNull(DataReader("documento")), "", DataReader("documento")))
-            forn.razao = CStr(IIf(IsDBNull(DataReader("razao")), "", DataReader("razao")))
-            forn.fantasia = CStr(IIf(IsDBNull(DataReader("fantasia")), "", DataReader("fantasia")))
-            forn.status = CInt(IIf(IsDBNull(DataReader("status")), 1, DataReader("status")))
+            forn.cod = IIf(IsDBNull(DataReader("cod_fornecedor")), 0, DataReader("cod_fornecedor"))
+            forn.tipo = IIf(IsDBNull(DataReader("tipo")), "", DataReader("tipo"))
+            forn.documento = IIf(IsDBNull(DataReader("documento")), "", DataReader("documento"))
+            forn.razao = IIf(IsDBNull(DataReader("razao")), "", DataReader("razao"))
+            forn.fantasia = IIf(IsDBNull(DataReader("fantasia")), "", DataReader("fantasia"))
+            forn.status = IIf(IsDBNull(DataReader("status")), 1, DataReader("status"))
 
             Lista.Add(forn)
             ' Each row gets a fresh instance so the list entries stay distinct objects.
@@ -65,7 +65,7 @@ Public Class FornecedorBLL
 
         Dim DataReader As MySqlDataReader = objAcessoDados.ExecuteAndGetReader(SQL)
         While DataReader.Read()
-            cod = CInt(IIf(IsDBNull(DataReader("cod_fornecedor")), 0, DataReader("cod_fornecedor")))
+            cod = IIf(IsDBNull(DataReader("cod_fornecedor")), 0, DataReader("cod_fornecedor"))
         End While
         DataReader.Close()
         Return cod
@@ -82,7 +82,7 @@ Public Class FornecedorBLL
         listaParametro.Add(Escapar(obj.documento))
         listaParametro.Add(Escapar(obj.razao))
         listaParametro.Add(Escapar(obj.fantasia))
-        listaParametro.Add(Escapar(CStr(obj.status)))
+        listaParametro.Add(Escapar(obj.status))
 
         If obj.acao = FlagAcao.Insert Then
 
@@ -132,31 +132,31 @@ Public Class FornecedorBLL
         ' contato and endereco must already be instances on a new Fornecedor, or these assignments
         ' throw.
         While DataReader.Read
-            objfornecedor.tipo = CStr(IIf(IsDBNull(DataReader("tipo")), "", DataReader("tipo")))
-            objfornecedor.documento = CStr(IIf(IsDBNull(DataReader("documento")), "", DataReader("documento")))
-            objfornecedor.razao = CStr(IIf(IsDBNull(DataReader("razao")), "", DataReader("razao")))
-            objfornecedor.fantasia = CStr(IIf(IsDBNull(DataReader("fantasia")), "", DataReader("fantasia")))
-            objfornecedor.status = CInt(IIf(IsDBNull(DataReader("status")), 1, DataReader("status")))
-            objfornecedor.contato.cod = CInt(IIf(IsDBNull(DataReader("cod_contato")), 0, DataReader("cod_contato")))
-            objfornecedor.contato.loja = CInt(IIf(IsDBNull(DataReader("loja")), 0, DataReader("loja")))
-            objfornecedor.contato.representante = CStr(IIf(IsDBNull(DataReader("Representante")), "", DataReader("Representante")))
-            objfornecedor.contato.email = CStr(IIf(IsDBNull(DataReader("Email")), "", DataReader("Email")))
-            objfornecedor.contato.telefone = CStr(IIf(IsDBNull(DataReader("Telefone")), "", DataReader("Telefone")))
-            objfornecedor.contato.celular = CStr(IIf(IsDBNull(DataReader("Celular")), "", DataReader("Celular")))
-            objfornecedor.contato.fax = CStr(IIf(IsDBNull(DataReader("Fax")), "", DataReader("Fax")))
-            objfornecedor.contato.status = CInt(IIf(IsDBNull(DataReader("status_contato")), 1, DataReader("status_contato")))
-            objfornecedor.endereco.cod = CInt(IIf(IsDBNull(DataReader("cod_endereco")), 0, DataReader("cod_endereco")))
-            objfornecedor.endereco.loja = CInt(IIf(IsDBNull(DataReader("loja_endereco")), 0, DataReader("loja_endereco")))
-            objfornecedor.endereco.cep = CInt(IIf(IsDBNull(DataReader("Cep")), 0, DataReader("Cep")))
-            objfornecedor.endereco.tipo = CStr(IIf(IsDBNull(DataReader("end_tipo")), "", DataReader("end_tipo")))
-            objfornecedor.endereco.logradouro = CStr(IIf(IsDBNull(DataReader("Logradouro")), "", DataReader("Logradouro")))
-            objfornecedor.endereco.numero = CInt(IIf(IsDBNull(DataReader("Numero")), 0, DataReader("Numero")))
-            objfornecedor.endereco.complemento = CStr(IIf(IsDBNull(DataReader("Complemento")), "", DataReader("Complemento")))
-            objfornecedor.endereco.cidade = CStr(IIf(IsDBNull(DataReader("Cidade")), "", DataReader("Cidade")))
-            objfornecedor.endereco.bairro = CStr(IIf(IsDBNull(DataReader("Bairro")), "", DataReader("Bairro")))
-            objfornecedor.endereco.uf = CStr(IIf(IsDBNull(DataReader("UF")), "", DataReader("UF")))
-            objfornecedor.endereco.status = CInt(IIf(IsDBNull(DataReader("status_endereco")), 1, DataReader("status_endereco")))
-            objfornecedor.cod = CInt(IIf(IsDBNull(DataReader("cod_fornecedor")), 0, DataReader("cod_fornecedor")))
+            objfornecedor.tipo = IIf(IsDBNull(DataReader("tipo")), "", DataReader("tipo"))
+            objfornecedor.documento = IIf(IsDBNull(DataReader("documento")), "", DataReader("documento"))
+            objfornecedor.razao = IIf(IsDBNull(DataReader("razao")), "", DataReader("razao"))
+            objfornecedor.fantasia = IIf(IsDBNull(DataReader("fantasia")), "", DataReader("fantasia"))
+            objfornecedor.status = IIf(IsDBNull(DataReader("status")), 1, DataReader("status"))
+            objfornecedor.contato.cod = IIf(IsDBNull(DataReader("cod_contato")), 0, DataReader("cod_contato"))
+            objfornecedor.contato.loja = IIf(IsDBNull(DataReader("loja")), 0, DataReader("loja"))
+            objfornecedor.contato.representante = IIf(IsDBNull(DataReader("Representante")), "", DataReader("Representante"))
+            objfornecedor.contato.email = IIf(IsDBNull(DataReader("Email")), "", DataReader("Email"))
+            objfornecedor.contato.telefone = IIf(IsDBNull(DataReader("Telefone")), "", DataReader("Telefone"))
+            objfornecedor.contato.celular = IIf(IsDBNull(DataReader("Celular")), "", DataReader("Celular"))
+            objfornecedor.contato.fax = IIf(IsDBNull(DataReader("Fax")), "", DataReader("Fax"))
+            objfornecedor.contato.status = IIf(IsDBNull(DataReader("status_contato")), 1, DataReader("status_contato"))
+            objfornecedor.endereco.cod = IIf(IsDBNull(DataReader("cod_endereco")), 0, DataReader("cod_endereco"))
+            objfornecedor.endereco.loja = IIf(IsDBNull(DataReader("loja_endereco")), 0, DataReader("loja_endereco"))
+            objfornecedor.endereco.cep = IIf(IsDBNull(DataReader("Cep")), 0, DataReader("Cep"))
+            objfornecedor.endereco.tipo = IIf(IsDBNull(DataReader("end_tipo")), "", DataReader("end_tipo"))
+            objfornecedor.endereco.logradouro = IIf(IsDBNull(DataReader("Logradouro")), "", DataReader("Logradouro"))
+            objfornecedor.endereco.numero = IIf(IsDBNull(DataReader("Numero")), 0, DataReader("Numero"))
+            objfornecedor.endereco.complemento = IIf(IsDBNull(DataReader("Complemento")), "", DataReader("Complemento"))
+            objfornecedor.endereco.cidade = IIf(IsDBNull(DataReader("Cidade")), "", DataReader("Cidade"))
+            objfornecedor.endereco.bairro = IIf(IsDBNull(DataReader("Bairro")), "", DataReader("Bairro"))
+            objfornecedor.endereco.uf = IIf(IsDBNull(DataReader("UF")), "", DataReader("UF"))
+            objfornecedor.endereco.status = IIf(IsDBNull(DataReader("status_endereco")), 1, DataReader("status_endereco"))
+            objfornecedor.cod = IIf(IsDBNull(DataReader("cod_fornecedor")), 0, DataReader("cod_fornecedor"))
         End While
         DataReader.Close()
         Return objfornecedor
