@@ -9,7 +9,7 @@ Public Class MovimentacaoBLL
 
         Dim bd As AcessoDados = New AcessoDados
         Dim sql As String = "DELETE from Movimentacao WHERE cod_pedido= " & cod & ""
-        bd.ExecuteQuery(sql.ToString())
+        bd.ExecuteQuery(sql)
 
         Return True
     End Function

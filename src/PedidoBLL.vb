@@ -67,7 +67,7 @@ Public Class PedidoBLL
         ' linked rows go first.
         Dim str As String = "DELETE from Movimentacao WHERE cod_pedido = " & cod & "; DELETE from Vendas WHERE cod_pedido= " & cod & "; DELETE from Pedidos WHERE cod_pedido= " & cod & "; DELETE from Carrinho WHERE cod_venda= " & cod
 
-        ado.ExecuteQuery(str.ToString)
+        ado.ExecuteQuery(str)
 
         Return True
     End Function

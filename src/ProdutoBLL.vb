@@ -131,8 +131,6 @@ Public Class ProdutoBLL
     Public Function Selecionar(cod As Integer) As Produto Implements iProduto(Of Produto).Selecionar
         'objeto leitor 
         Dim dr As MySqlDataReader
-        Dim var As New List(Of String)
-        Dim lista As List(Of Produto)
         'objeto usado para ter acesso aos dados
         Dim acesso As AcessoDados
 
@@ -152,8 +150,6 @@ Public Class ProdutoBLL
         acesso = New AcessoDados
         'executa a SQL e armazena os dados retornados no DataReader
         dr = acesso.ExecuteAndGetReader(sql.ToString)
-        'cria lista vazia para armazenar os dados retornados
-        lista = New List(Of Produto)
 
         'cria objeto do tipo PRODUTO que ira representar UM registro
         Dim p As New Produto

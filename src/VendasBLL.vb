@@ -70,7 +70,6 @@ Public Class VendasBLL
         Dim _mov As Venda = Nothing
         Dim _vm As List(Of Venda)
         Dim _reader As MySql.Data.MySqlClient.MySqlDataReader
-        _strSQL = ""
 
 
         _vm = New List(Of Venda)
