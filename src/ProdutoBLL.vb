@@ -18,21 +18,21 @@ Public Class ProdutoBLL
 
     Public Function Consultar(obj As Produto) As System.Collections.Generic.List(Of Produto) Implements iProduto(Of Produto).Consultar
         Dim dr As MySqlDataReader
-        Dim var As New List(Of String)
+        Dim valores As New List(Of String)
         Dim lista As List(Of Produto)
         Dim acesso As AcessoDados
         Dim sql As New StringBuilder
 
-        var.Add(Escapar(obj.barras))
-        var.Add(Escapar(obj.produto))
-        var.Add(Escapar(obj.modelo))
-        var.Add(Escapar(obj.status))
+        valores.Add(Escapar(obj.barras))
+        valores.Add(Escapar(obj.produto))
+        valores.Add(Escapar(obj.modelo))
+        valores.Add(Escapar(obj.status))
 
         sql.Append("select t1.cod_produto,t1.barras,t1.produto,t1.modelo,t2.nome as 'cor',t3.nome as 'tamanho',est_atual,est_fisico,venda,status from Produtos t1 ")
         sql.Append("LEFT JOIN Cores t2 ON t1.cod_cor = t2.cod_cor ")
         sql.Append("LEFT JOIN Tamanhos t3 ON t1.cod_tamanho = t3.cod_tamanho ")
-        sql.AppendFormat("where barras like '%{0}%' and  produto like '%{1}%'", var.ToArray)
-        sql.AppendFormat(" and modelo like '%{2}%' and status like '%{3}%' ", var.ToArray)
+        sql.AppendFormat("where barras like '%{0}%' and  produto like '%{1}%'", valores.ToArray)
+        sql.AppendFormat(" and modelo like '%{2}%' and status like '%{3}%' ", valores.ToArray)
 
         acesso = New AcessoDados
         dr = acesso.ExecuteAndGetReader(sql.ToString)

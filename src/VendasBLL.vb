@@ -67,12 +67,12 @@ Public Class VendasBLL
         Dim _acd As New AcessoDados
         Dim _strSQL As String = ""
 
-        Dim _mov As Venda = Nothing
-        Dim _vm As List(Of Venda)
+        Dim _venda As Venda = Nothing
+        Dim _vendas As List(Of Venda)
         Dim _reader As MySql.Data.MySqlClient.MySqlDataReader
 
 
-        _vm = New List(Of Venda)
+        _vendas = New List(Of Venda)
 
         ' The left join keeps sales with no matching Formas row. Their Formas columns then read as
         ' DBNull.
@@ -81,26 +81,26 @@ Public Class VendasBLL
 
         While _reader.Read
             With _reader
-                _mov = New Venda
+                _venda = New Venda
                 ' DBNull columns fall back to 0 or empty text. An order with no sales yields an
                 ' empty list.
-                _mov.cod = IIf(IsDBNull(_reader("cod_venda")), 0, _reader("cod_venda"))
-                _mov.funcionario.cod = IIf(IsDBNull(_reader("cod_funcionario")), 0, _reader("cod_funcionario"))
-                _mov.data = IIf(IsDBNull(_reader("Data")), "", _reader("Data"))
-                _mov.hora = IIf(IsDBNull(_reader("Hora")), "", _reader("Hora"))
-                _mov.pago = IIf(IsDBNull(_reader("pago")), 0, _reader("pago"))
-                _mov.forma.cod = IIf(IsDBNull(_reader("cod_forma")), 0, _reader("cod_forma"))
-                _mov.forma.nome = IIf(IsDBNull(_reader("Nome")), 0, _reader("Nome"))
-                _mov.desconto = IIf(IsDBNull(_reader("desc")), 0, _reader("desc"))
-                _mov.caixa = IIf(IsDBNull(_reader("Caixa")), 0, _reader("Caixa"))
-                _mov.referencia = IIf(IsDBNull(_reader("cod_pedido")), 0, _reader("cod_pedido"))
-                _mov.troco = IIf(IsDBNull(_reader("troco")), 0, _reader("troco"))
-                _vm.Add(_mov)
+                _venda.cod = IIf(IsDBNull(_reader("cod_venda")), 0, _reader("cod_venda"))
+                _venda.funcionario.cod = IIf(IsDBNull(_reader("cod_funcionario")), 0, _reader("cod_funcionario"))
+                _venda.data = IIf(IsDBNull(_reader("Data")), "", _reader("Data"))
+                _venda.hora = IIf(IsDBNull(_reader("Hora")), "", _reader("Hora"))
+                _venda.pago = IIf(IsDBNull(_reader("pago")), 0, _reader("pago"))
+                _venda.forma.cod = IIf(IsDBNull(_reader("cod_forma")), 0, _reader("cod_forma"))
+                _venda.forma.nome = IIf(IsDBNull(_reader("Nome")), 0, _reader("Nome"))
+                _venda.desconto = IIf(IsDBNull(_reader("desc")), 0, _reader("desc"))
+                _venda.caixa = IIf(IsDBNull(_reader("Caixa")), 0, _reader("Caixa"))
+                _venda.referencia = IIf(IsDBNull(_reader("cod_pedido")), 0, _reader("cod_pedido"))
+                _venda.troco = IIf(IsDBNull(_reader("troco")), 0, _reader("troco"))
+                _vendas.Add(_venda)
             End With
         End While
 
         _reader.Close()
 
-        Return _vm
+        Return _vendas
     End Function
 End Class
